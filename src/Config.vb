@@ -103,6 +103,9 @@ Public Class Config
         Dim node As XmlNode = _XmlDocument("configuration")("appSettings")
 
         For Each node In _XmlDocument("configuration")("appSettings")
+            If node.Name = "add" Then
+                retList.Add(node.Attributes.GetNamedItem("key").Value)
+            End If
         Next
         Return (retList)
     End Function
@@ -136,7 +139,7 @@ Public Class Config
             attKey.Value = Key
             add.Attributes.Append(attKey)
             Dim attValue As XmlAttribute = _XmlDocument.CreateAttribute("value")
-            attValue.Value = Value
+            attValue.Value = If(Key = KeyPassword, Encoding(Value), Value)
             add.Attributes.Append(attValue)
         End If
     End Sub
