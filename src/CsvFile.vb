@@ -63,11 +63,10 @@ Public Class CsvOutputFile
     ''' line.
     ''' </summary>
     Public Sub OutputRow(Optional ByVal NewLine As Boolean = True)
-        Dim Enum1 As System.Collections.IEnumerator = CType(columns.GetEnumerator(), System.Collections.IEnumerator)
-        Dim _i As Integer
-        For _i = 0 To columns.Count - 1
-            If (_i > 0) Then writer.Write(Me._Separator)
-            writer.Write(columns(_i))
+        Dim i As Integer
+        For i = 0 To columns.Count - 1
+            If (i > 0) Then writer.Write(Me._Separator)
+            writer.Write(columns(i))
         Next
 
         If NewLine Then writer.WriteLine()
