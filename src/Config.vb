@@ -37,7 +37,7 @@ Public Class Config
     Public Function GetValue(ByVal Key As String) As String
         Dim value As String = ""
 
-        Dim node As XmlNode = _XmlDocument("configuration")("appSettings")
+        Dim node As XmlNode
 
         ' The first add element with a matching key wins, and later duplicates are ignored.
         ' Comment nodes are skipped because their name is not "add".
@@ -98,16 +98,15 @@ Public Class Config
     End Function
 
     Public Function GetKeyList() As List(Of String)
-        Dim value As String = ""
         Dim retList As New List(Of String)
-        Dim node As XmlNode = _XmlDocument("configuration")("appSettings")
+        Dim node As XmlNode
 
         For Each node In _XmlDocument("configuration")("appSettings")
             If node.Name = "add" Then
                 retList.Add(node.Attributes.GetNamedItem("key").Value)
             End If
         Next
-        Return (retList)
+        Return retList
     End Function
 
     ''' <summary>
@@ -115,13 +114,13 @@ Public Class Config
     ''' otherwise a new one is appended under appSettings.
     ''' </summary>
     Public Sub SetValue(ByVal Key As String, ByVal Value As String)
-        Dim addFlug As Boolean = False
+        Dim found As Boolean = False
         Dim node As XmlNode
 
         For Each node In _XmlDocument("configuration")("appSettings")
             If node.Name = "add" Then
                 If node.Attributes.GetNamedItem("key").Value = Key Then
-                    addFlug = True
+                    found = True
                     If Key = KeyPassword Then
                         Value = Encoding(Value)
                     End If
@@ -131,7 +130,7 @@ Public Class Config
             End If
         Next
 
-        If Not addFlug Then
+        If Not found Then
             node = _XmlDocument("configuration")("appSettings")
             Dim add As XmlElement = _XmlDocument.CreateElement("add")
             node.AppendChild(add)
